@@ -29,10 +29,10 @@ Class Main
             Arduino.EnableDigitalPort(3, True)
             Arduino.EnableDigitalTrigger(3, True)
 
-            Arduino.SetDigitalDirection(13, Arduino.DigitalDirection.OUTPUT)
+            Arduino.SetDigitalDirection(13, Arduino.DigitalDirection.DigitalOutput)
             Arduino.EnableDigitalPort(13, True)
 
-            Arduino.SetDigitalDirection(5, Arduino.DigitalDirection.POWMOUT)
+            Arduino.SetDigitalDirection(5, Arduino.DigitalDirection.PWMOutput)
             Arduino.EnableDigitalPort(5, True)
 
             Arduino.EnableAnalogPort(1, True)
