@@ -55,4 +55,105 @@ Public Class ArduinoTests
             "GetDigitalValue: Port 14 is not allowed",
             "GetAnalogValue: Port 6 is not allowed"}, log)
     End Sub
+
+    Private Shared ReadOnly WatchdogFrame As Byte() = {40, 0, 0, 0, 41}
+
+    ''' <summary>Starts the library on the cable and reads the two watchdog frames it sends.</summary>
+    Private Shared Function Connect(Cable As Cable) As Arduino
+        Dim Board As New Arduino(Cable.ComPort, "9600")
+        Assert.True(Board.StartCommunication())
+        Assert.Equal(WatchdogFrame.Concat(WatchdogFrame), Cable.Receive(10))
+        Return Board
+    End Function
+
+    <Fact>
+    Public Sub StartCommunicationOpensThePortAndSendsTwoWatchdogFrames()
+        Using Cable As New Cable()
+            Dim Board As New Arduino(Cable.ComPort)
+            Dim log = Logged(Board)
+            Assert.True(Board.StartCommunication())
+            Assert.Equal(WatchdogFrame.Concat(WatchdogFrame), Cable.Receive(10))
+            Assert.Equal({"StartCommunication: Serial port is open"}, log)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EachCommandSendsItsFrame()
+        Using Cable As New Cable()
+            Dim Board = Connect(Cable)
+            Board.SetDigitalDirection(2, Arduino.DigitalDirection.Input)
+            Board.SetDigitalDirection(13, Arduino.DigitalDirection.DigitalOutput)
+            Board.SetDigitalDirection(5, Arduino.DigitalDirection.PWMOutput)
+            Board.SetDigitalValue(13, 1)
+            Board.SetDigitalValue(13, 2)
+            Board.SetDigitalValue(5, 200)
+            Board.EnableDigitalPort(2, True)
+            Board.EnableDigitalPort(2, False)
+            Board.EnableAnalogPort(1, True)
+            Board.EnableAnalogPort(1, False)
+            Board.EnableServoPort(9, True)
+            Board.EnableServoPort(9, False)
+            Board.SetServoValue(10, 179)
+            Board.EnableDigitalTrigger(3, True)
+            Board.EnableDigitalTrigger(3, False)
+            Board.EnableAnalogTrigger(1, 20)
+            Board.GetDigitalValue(2)
+            Board.GetAnalogValue(0)
+            Assert.Equal(New Byte() {
+                40, 82, 2, 0, 41, 40, 82, 13, 1, 41, 40, 82, 5, 2, 41,
+                40, 80, 13, 1, 41, 40, 80, 5, 200, 41,
+                40, 68, 2, 1, 41, 40, 68, 2, 0, 41,
+                40, 65, 1, 1, 41, 40, 65, 1, 0, 41,
+                40, 81, 9, 1, 41, 40, 81, 9, 0, 41,
+                40, 79, 10, 179, 41,
+                40, 84, 3, 1, 41, 40, 84, 3, 0, 41,
+                40, 83, 1, 20, 41,
+                40, 86, 2, 0, 41,
+                40, 87, 0, 0, 41}, Cable.Receive(85))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WhatTheBoardSendsRaisesItsEvents()
+        Using Cable As New Cable()
+            Dim Board = Connect(Cable)
+            Dim log = Logged(Board)
+            Dim Data As New Concurrent.ConcurrentQueue(Of String)
+            AddHandler Board.DigitalDataReceived, Sub(Port, Value) Data.Enqueue("D" & Port & "=" & Value)
+            AddHandler Board.AnalogDataReceived, Sub(Port, Value) Data.Enqueue("A" & Port & "=" & Value)
+
+            Cable.Send(40, 68, 2, 1, 41)
+            Cable.Send(40, 65, 1, 2, 10, 41)
+            Cable.Send(7, 7, 40, 68, 3, 0, 41)
+            Cable.Send(40, 68, 2)
+            Threading.Thread.Sleep(200)
+            Cable.Send(0, 41)
+            Assert.True(Cable.WaitFor(Function() Data.Count = 4))
+            Assert.Equal({"D2=1", "A1=520", "D3=0", "D2=0"}, Data)
+
+            Cable.Send(40, 81, 104, 105, 41)
+            Cable.Send(40, 90, 1, 41)
+            Cable.Send(40, 68, 41)
+            Assert.True(Cable.WaitFor(Function() log.Count = 3))
+            Assert.Equal({"Arduino Q msg: 40 81 104 105 41 ", "Arduino msg: 40 90 1 41 ", "Error:bad commandformat received"}, log)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub KeepaliveRestartsTheWatchdogAndItsLackLosesTheConnection()
+        Using Cable As New Cable()
+            Dim Board = Connect(Cable)
+            Dim Events As New Concurrent.ConcurrentQueue(Of String)
+            AddHandler Board.WatchdogReceived, Sub() Events.Enqueue("H")
+            AddHandler Board.ConnectionLost, Sub() Events.Enqueue("lost")
+            Threading.Thread.Sleep(3000)
+            Cable.Send(40, 72, 41)
+            Dim Clock = Stopwatch.StartNew()
+            Assert.True(Cable.WaitFor(Function() Events.Count = 1))
+            Assert.True(Cable.WaitFor(Function() Events.Count = 2, 8000))
+            Assert.InRange(Clock.ElapsedMilliseconds, 4500, 6500)
+            Threading.Thread.Sleep(5500)
+            Assert.Equal({"H", "lost"}, Events)
+        End Using
+    End Sub
 End Class

@@ -121,6 +121,7 @@ Public Class Arduino
     Private Receiving As Boolean
     'WatchDog controller
     Private WithEvents WatchDogTimer As System.Timers.Timer
+    Private WithEvents CheckTimer As System.Timers.Timer
     'Events
     Public Event DigitalDataReceived(ByVal DPortNr As Integer, ByVal Value As Integer)
     Public Event AnalogDataReceived(ByVal APortNr As Integer, ByVal Value As Integer)
@@ -140,8 +141,6 @@ Public Class Arduino
             ' create serialPort
             serialPort1.PortName = _ComPort
             serialPort1.BaudRate = _BaudRate
-            ' Raises DataReceived as soon as a single byte arrives.
-            serialPort1.ReceivedBytesThreshold = 1
             '' make the COM port object and open the serial port.
             '' open serialPort
             serialPort1.Open()
@@ -175,6 +174,8 @@ Public Class Arduino
             WatchDogTimer = New Timers.Timer(5000D)
             WatchDogTimer.Enabled = True
             WatchDogTimer.Start()
+            CheckTimer = New Timers.Timer(10D)
+            CheckTimer.Start()
 
             ' The receive handler is attached only after the watchdog commands are sent. Bytes
             ' arriving before that stay in the port buffer and are read together with the next
@@ -204,7 +205,7 @@ Public Class Arduino
         End If
     End Sub
 
-    Private Sub CheckTimerElapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
+    Private Sub CheckTimerElapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles CheckTimer.Elapsed
         If Receiving = False Then
             Receiving = True
             ProcessSerialData()
