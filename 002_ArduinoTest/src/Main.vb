@@ -18,6 +18,7 @@ Class Main
         AddHandler Arduino.AnalogDataReceived, AddressOf ArduinoAnalogData
         AddHandler Arduino.LogMessageReceived, AddressOf WriteLog
         AddHandler Arduino.ConnectionLost, AddressOf ConnectionLost
+        AddHandler Arduino.WatchdogReceived, AddressOf Watchdog
         ' If the port fails to open, no pin is configured, but the buttons and timer still call
         ' into Arduino.
         If Arduino.StartCommunication() = True Then
