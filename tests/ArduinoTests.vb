@@ -56,24 +56,23 @@ Public Class ArduinoTests
             "GetAnalogValue: Port 6 is not allowed"}, log)
     End Sub
 
-    Private Shared ReadOnly WatchdogFrame As Byte() = {40, 0, 0, 0, 41}
-
-    ''' <summary>Starts the library on the cable and reads the two watchdog frames it sends.</summary>
+    ''' <summary>
+    ''' Starts the library on the cable as ArduinoTest does: it logs that the port is open and sends
+    ''' two watchdog frames.
+    ''' </summary>
     Private Shared Function Connect(Cable As Cable) As Arduino
         Dim Board As New Arduino(Cable.ComPort, "9600")
+        Dim log = Logged(Board)
         Assert.True(Board.StartCommunication())
-        Assert.Equal(WatchdogFrame.Concat(WatchdogFrame), Cable.Receive(10))
+        Assert.Equal({"StartCommunication: Serial port is open"}, log)
+        Assert.Equal(New Byte() {40, 0, 0, 0, 41, 40, 0, 0, 0, 41}, Cable.Receive(10))
         Return Board
     End Function
 
     <Fact>
     Public Sub StartCommunicationOpensThePortAndSendsTwoWatchdogFrames()
         Using Cable As New Cable()
-            Dim Board As New Arduino(Cable.ComPort)
-            Dim log = Logged(Board)
-            Assert.True(Board.StartCommunication())
-            Assert.Equal(WatchdogFrame.Concat(WatchdogFrame), Cable.Receive(10))
-            Assert.Equal({"StartCommunication: Serial port is open"}, log)
+            Connect(Cable)
         End Using
     End Sub
 

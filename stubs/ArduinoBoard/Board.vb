@@ -14,13 +14,14 @@ Module Board
     Private ReadOnly AnalogThreshold(5) As Integer
     Private Started As Boolean
     Private WithEvents Keepalive As New Timers.Timer(1000)
+    Private Const Usage As String = "Type: d PORT VALUE, a PORT VALUE, q TEXT, quit"
 
     Sub Main(Args() As String)
         Port = New SerialPort(Args(0), 9600)
         Port.Open()
         Dim Reader As New Threading.Thread(AddressOf ReadCommands) With {.IsBackground = True}
         Reader.Start()
-        Console.WriteLine("Board on " & Args(0) & ". Type: d PORT VALUE, a PORT VALUE, q TEXT, quit")
+        Console.WriteLine("Board on " & Args(0) & ". " & Usage)
         Do
             Dim Line = Console.ReadLine()
             If Line Is Nothing OrElse Line.Trim() = "quit" Then Exit Do
@@ -34,7 +35,7 @@ Module Board
                     Case "q"
                         Send({81}.Concat(Text.Encoding.ASCII.GetBytes(Line.Trim().Substring(2)).Select(Function(B) CInt(B))).ToArray())
                     Case Else
-                        Console.WriteLine("Type: d PORT VALUE, a PORT VALUE, q TEXT, quit")
+                        Console.WriteLine(Usage)
                 End Select
             Catch ex As Exception
                 Console.WriteLine("Not understood: " & ex.Message)
