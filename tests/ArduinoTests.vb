@@ -128,7 +128,14 @@ Public Class ArduinoTests
             Threading.Thread.Sleep(200)
             Cable.Send(0, 41)
             Assert.True(Cable.WaitFor(Function() Data.Count = 4))
-            Assert.Equal({"D2=1", "A1=520", "D3=0", "D2=0"}, Data)
+            Assert.Equal({"D2=1", "A1=522", "D3=0", "D2=0"}, Data)
+
+            ' More bytes than the buffer holds at once, and a start byte followed by noise that fills it.
+            Cable.Send(Enumerable.Repeat(New Byte() {40, 65, 1, 1, 7, 41}, 6).SelectMany(Function(Frame) Frame).ToArray())
+            Cable.Send(New Byte() {40}.Concat(Enumerable.Repeat(CByte(7), 30)).ToArray())
+            Cable.Send(40, 68, 3, 1, 41)
+            Assert.True(Cable.WaitFor(Function() Data.Count = 11))
+            Assert.Equal(Enumerable.Repeat("A1=263", 6).Concat({"D3=1"}), Data.Skip(4))
 
             Cable.Send(40, 81, 104, 105, 41)
             Cable.Send(40, 90, 1, 41)

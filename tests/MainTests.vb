@@ -61,7 +61,7 @@ Public Class MainTests
             Form.Button3.PerformClick()
             Assert.Equal(New Byte() {40, 86, 2, 0, 41, 40, 87, 0, 0, 41}, Cable.Receive(10))
             Cable.Send(40, 65, 0, 2, 10, 41)
-            Assert.True(Cable.WaitFor(Function() Form.Label3.Text = "520"))
+            Assert.True(Cable.WaitFor(Function() Form.Label3.Text = "522"))
         End Using
     End Sub
 

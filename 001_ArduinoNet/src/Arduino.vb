@@ -118,7 +118,7 @@ Public Class Arduino
         _BaudRate = CType(BaudRate.Trim, Integer)
     End Sub
     Private CommandBuffer As String
-    Private Receiving As Boolean
+    Private Receiving As Integer
     'WatchDog controller
     Private WithEvents WatchDogTimer As System.Timers.Timer
     Private WithEvents CheckTimer As System.Timers.Timer
@@ -135,6 +135,10 @@ Public Class Arduino
         Dim Watchdog(5) As Byte
         Try
 
+            ' A port opened by an earlier call is closed first, so that it can be opened again.
+            If Not IsNothing(serialPort1) Then
+                serialPort1.Dispose()
+            End If
             Dim components As New System.ComponentModel.Container '' required by windows/framework
             serialPort1 = New System.IO.Ports.SerialPort(components) '' required by windows/framework
 
@@ -198,18 +202,16 @@ Public Class Arduino
         ' DataReceived is raised on a secondary thread. While one call is parsing, another returns
         ' without reading, and the running call still picks up those bytes because it loops while
         ' BytesToRead is above 0.
-        If Receiving = False Then
-            Receiving = True
+        If Interlocked.CompareExchange(Receiving, 1, 0) = 0 Then
             ProcessSerialData()
-            Receiving = False
+            Receiving = 0
         End If
     End Sub
 
     Private Sub CheckTimerElapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles CheckTimer.Elapsed
-        If Receiving = False Then
-            Receiving = True
+        If Interlocked.CompareExchange(Receiving, 1, 0) = 0 Then
             ProcessSerialData()
-            Receiving = False
+            Receiving = 0
         End If
     End Sub
 
@@ -504,14 +506,14 @@ Public Class Arduino
             'Read as long soon is there are bytes waiting and DataThreshold is met
             While serialPort1.BytesToRead > 0
                 'Add every byte to the databuffer
-                ReadBytes = serialPort1.Read(CBuffer, BufferPointer, serialPort1.BytesToRead())
+                ReadBytes = serialPort1.Read(CBuffer, BufferPointer, Math.Min(serialPort1.BytesToRead(), CBuffer.Length - BufferPointer))
                 BufferPointer = BufferPointer + ReadBytes
 
                 'As long as there is data, parse it
                 While BufferPointer > 0
                     'Try to find start of command sequence
                     Dim CommandStart As Integer = -1
-                    For Index As Int16 = 0 To BufferPointer
+                    For Index As Int16 = 0 To BufferPointer - 1
                         If CBuffer(Index) = 40 Then
                             'CommandFound
                             CommandStart = Index
@@ -530,7 +532,7 @@ Public Class Arduino
                     End If
 
                     Dim CommandEnd As Integer = 0
-                    For Index As Int16 = 0 To BufferPointer
+                    For Index As Int16 = 0 To BufferPointer - 1
                         If CBuffer(Index) = 41 Then
                             'Command End found
                             CommandEnd = Index
@@ -552,6 +554,9 @@ Public Class Arduino
 
                         'Shiftleft buffer 
                         LeftShiftCBuffer(CommandEnd + 1)
+                    ElseIf BufferPointer = CBuffer.Length Then
+                        ' A full buffer without an end byte holds no frame: drop its start byte.
+                        LeftShiftCBuffer(1)
                     Else
 
                         'Not full command received, exit parse loop and wait for new bytes
@@ -618,9 +623,9 @@ Public Class Arduino
                     Case "A"c
                         'Analog port received
                         bPort = CommandBytes(2)
-                        ' Combines the two data bytes as high * 255 + low. For example, bytes 2
-                        ' and 10 give 2 * 255 + 10 = 520.
-                        Data = CommandBytes(3) * 255 + CommandBytes(4)
+                        ' Combines the two data bytes as high * 256 + low. For example, bytes 2
+                        ' and 10 give 2 * 256 + 10 = 522.
+                        Data = CommandBytes(3) * 256 + CommandBytes(4)
                         'Fire the events
                         RaiseEvent AnalogDataReceived(bPort, Data)
                     Case "H"c

@@ -58,7 +58,7 @@ Module Board
     End Sub
 
     Private Sub SendAnalog(Pin As Integer)
-        Send(65, Pin, Analog(Pin) \ 255, Analog(Pin) Mod 255)
+        Send(65, Pin, Analog(Pin) \ 256, Analog(Pin) Mod 256)
     End Sub
 
     ''' <summary>Reads the five-byte command frames, 40 code port data 41, and answers them.</summary>
