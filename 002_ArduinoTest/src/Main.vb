@@ -22,11 +22,11 @@ Class Main
         ' If the port fails to open, no pin is configured, but the buttons and timer still call
         ' into Arduino.
         If Arduino.StartCommunication() = True Then
-            Arduino.SetDigitalDirection(2, Arduino.DigitalDirection.INPUT)
+            Arduino.SetDigitalDirection(2, Arduino.DigitalDirection.Input)
             Arduino.EnableDigitalPort(2, True)
             Arduino.EnableDigitalTrigger(2, True)
 
-            Arduino.SetDigitalDirection(3, Arduino.DigitalDirection.INPUT)
+            Arduino.SetDigitalDirection(3, Arduino.DigitalDirection.Input)
             Arduino.EnableDigitalPort(3, True)
             Arduino.EnableDigitalTrigger(3, True)
 
@@ -187,12 +187,12 @@ Class Main
     ''' This slider drives servo pin 10, and ServoTrackBar2 drives pin 9. Both run 0 to 179. Nothing
     ''' is sent until the first scroll, so the 90 set in the designer is never sent on its own.
     ''' </summary>
-    Private Sub TrackBar1_Scroll(sender As Object, e As EventArgs) Handles ServoTrackBar1.Scroll
+    Private Sub ServoTrackBar1_Scroll(sender As Object, e As EventArgs) Handles ServoTrackBar1.Scroll
         ServoVal1.Text = ServoTrackBar1.Value.ToString
         Arduino.SetServoValue(10, Me.ServoTrackBar1.Value)
     End Sub
 
-    Private Sub ServoTrackBar_Scroll(sender As Object, e As EventArgs) Handles ServoTrackBar2.Scroll
+    Private Sub ServoTrackBar2_Scroll(sender As Object, e As EventArgs) Handles ServoTrackBar2.Scroll
         ServoVal2.Text = ServoTrackBar2.Value.ToString
         Arduino.SetServoValue(9, Me.ServoTrackBar2.Value)
     End Sub
